@@ -201,7 +201,7 @@ Public Property vtMax() As Double
 
         Dim Value2 As String = Text
         If Value2.Length = 0 Then
-            Text = theDefault2
+            TheValue = theDefault2
         Else
             ' Doubled separators and spaces are removed before parsing, so "1..5" reads as 1.5.
             Value2 = Replace(Value2, "..", ".")

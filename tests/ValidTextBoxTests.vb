@@ -151,4 +151,18 @@ Public Class ValidTextBoxTests
         box.vtConvIt = True
         Assert.Equal("3", box.Text)
     End Sub
+
+    <Fact>
+    Public Sub EmptyTextTakesDefault()
+        Dim box As New TestBox With {.vtDefault = 5, .vtFormat = "0.00", .Text = "42"}
+        box.Press(ControlChars.Cr)
+        box.Text = ""
+        box.Press(ControlChars.Cr)
+        Assert.Equal("5.00", box.Text)
+        Assert.Equal(5, box.vtValue)
+        box = New TestBox With {.vtDefault = 5, .vtConv = 2, .vtFormat2 = "0.0", .vtConvIt = True, .vtValue = 100, .Text = ""}
+        box.LeaveBox()
+        Assert.Equal("10.0", box.Text)
+        Assert.Equal(5, box.vtValue)
+    End Sub
 End Class
