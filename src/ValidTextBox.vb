@@ -177,7 +177,7 @@ Public Property vtMax() As Double
     Private Sub ValidateIt()
         Dim Min As Double
         Dim Max As Double
-        Dim theDefault2 As Double
+        Dim DisplayDefault As Double
         If TheConvIt Then
             ' A zero factor is replaced by 1 for good, so the division back to base units below
             ' never divides by zero.
@@ -187,28 +187,28 @@ Public Property vtMax() As Double
             If TheConv = 123 Then
                 Min = Me.TheMin * 9 / 5 + 32
                 Max = Me.TheMax * 9 / 5 + 32
-                theDefault2 = Me.TheDefault * 9 / 5 + 32
+                DisplayDefault = Me.TheDefault * 9 / 5 + 32
             Else
                 Min = Me.TheMin * Me.TheConv
                 Max = Me.TheMax * Me.TheConv
-                theDefault2 = Me.TheDefault * Me.TheConv
+                DisplayDefault = Me.TheDefault * Me.TheConv
             End If
         Else
             Min = Me.TheMin
             Max = Me.TheMax
-            theDefault2 = Me.TheDefault
+            DisplayDefault = Me.TheDefault
         End If
 
-        Dim Value2 As String = Text
-        If Value2.Length = 0 Then
-            TheValue = theDefault2
+        Dim InputText As String = Text
+        If InputText.Length = 0 Then
+            TheValue = DisplayDefault
         Else
             ' Doubled separators and spaces are removed before parsing, so "1..5" reads as 1.5.
-            Value2 = Replace(Value2, "..", ".")
-            Value2 = Replace(Value2, ",,", ",")
-            Value2 = Replace(Value2, " ", "")
+            InputText = Replace(InputText, "..", ".")
+            InputText = Replace(InputText, ",,", ",")
+            InputText = Replace(InputText, " ", "")
             Try
-                Me.TheValue = CDbl(Value2)
+                Me.TheValue = CDbl(InputText)
                 If TheValue < Min Then
                     TheValue = Min
                 ElseIf TheValue > Max Then
@@ -216,7 +216,7 @@ Public Property vtMax() As Double
                 End If
             Catch
                 ' Text that cannot be parsed takes the default, already in display units.
-                TheValue = theDefault2
+                TheValue = DisplayDefault
             End Try
         End If
 
