@@ -164,7 +164,7 @@ Public Property vtMax() As Double
         InitializeComponent()
     End Sub
 
-    Private Sub ValidText_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Enter
+    Private Sub ValidTextBox_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Enter
         Entered = True
         SelectAll()
     End Sub
